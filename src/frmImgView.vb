@@ -154,6 +154,7 @@ L0:
                     Now_Temp_Image_Delete()
                     Application.DoEvents()
                     PictureBox1.Image = Now_Temp_Image_Get()
+                    Control_Visible_Set()
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
