@@ -11,7 +11,11 @@ Public Class frmImgView
         ' Only the first dropped file is used, and only a .zip is passed on.
         Dim zipFilePath As String = e.Data.GetData(DataFormats.FileDrop)(0)
         If Path.GetExtension(zipFilePath).ToLower = ".zip" Then
-            Zip_File_Open(zipFilePath)
+            Try
+                Zip_File_Open(zipFilePath)
+            Catch ex As Exception
+                MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Try
         End If
     End Sub
 
@@ -112,8 +116,8 @@ L0:
                 PictureBox1.SizeMode = PictureBoxSizeMode.Zoom
                 PictureBox1.Dock = DockStyle.Fill
 
-                Panel1.Width = Me.ClientRectangle.Width
-                Panel1.Height = Me.ClientRectangle.Height - Panel1.Top
+                Panel1.Width = ToolStripContainer1.ContentPanel.ClientRectangle.Width
+                Panel1.Height = ToolStripContainer1.ContentPanel.ClientRectangle.Height - Panel1.Top
                 Panel2.Width = Panel1.Width
 
                 TrackBar1.Enabled = False
@@ -153,7 +157,9 @@ L0:
                     ' fetched.
                     Now_Temp_Image_Delete()
                     Application.DoEvents()
+                    Dim bf_Image As Image = PictureBox1.Image
                     PictureBox1.Image = Now_Temp_Image_Get()
+                    If bf_Image IsNot Nothing Then bf_Image.Dispose()
                     Control_Visible_Set()
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -178,6 +184,7 @@ L0:
     End Sub
     Private Sub Zip_File_Open(zipFilePath As String)
         Open_ImgView_and_FileName = zipFilePath
+        Dim bf_Image As Image = PictureBox1.Image
         ' The extension alone decides. Image extensions are shown directly with paging off, and
         ' anything else is treated as an archive.
         Select Case Path.GetExtension(Open_ImgView_and_FileName).ToLower
@@ -209,11 +216,17 @@ L0:
                     MessageBox.Show("解凍・失敗", "zip取得失敗", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
         End Select
+        ' The image that was shown is released once another has taken its place.
+        If bf_Image IsNot Nothing AndAlso bf_Image IsNot PictureBox1.Image Then bf_Image.Dispose()
     End Sub
 
     Private Sub bf_ZipFile_Open()
         Me.Enabled = False
-        Zip_File_Open(Open_ImgView_and_FileName)
+        Try
+            Zip_File_Open(Open_ImgView_and_FileName)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
         Me.Enabled = True
     End Sub
 
@@ -316,6 +329,7 @@ L0:
                         System.IO.File.Copy(temp_imgfile_path, .FileName)
                         MessageBox.Show($"画像を保存しました。", "保存しました", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Catch ex As Exception
+                        MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
                 End If
             End With

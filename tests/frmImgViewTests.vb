@@ -85,6 +85,21 @@ Public Class frmImgViewTests
         If failure IsNot Nothing Then Throw failure
     End Sub
 
+    ' Answers OK to each message box while the returned timer runs, and notes its caption.
+    Private Shared Function AnswerMessages(captions As List(Of String)) As Timer
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick,
+            Sub()
+                Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault
+                If box IsNot Nothing AndAlso box.GetType.Name = "MessageBoxForm" Then
+                    captions.Add(box.Text)
+                    box.DialogResult = DialogResult.OK
+                End If
+            End Sub
+        timer.Start()
+        Return timer
+    End Function
+
     Private Shared Function PageNames() As String()
         Return copy_fileObject.Select(Function(entry) entry.Name).ToArray
     End Function
@@ -130,6 +145,16 @@ Public Class frmImgViewTests
         Dim form As frmImgView = OpenForm(Picture("1.png", 32, 24, Color.Blue))
         Assert.Equal(New Size(32, 24), form.PictureBox1.Image.Size)
         Assert.False(form.Button1.Enabled OrElse form.Button2.Enabled)
+
+        ' A picture that cannot be read shows the error, and the window stays usable.
+        Dim bad As String = Path.Combine(dir, "bad.png")
+        File.WriteAllText(bad, "not a picture")
+        Dim captions As New List(Of String)
+        Using AnswerMessages(captions)
+            form = OpenForm(bad)
+        End Using
+        Assert.Equal({"Error"}, captions)
+        Assert.True(form.Enabled)
     End Sub
 
     <Fact>
@@ -156,6 +181,13 @@ Public Class frmImgViewTests
         Handler(form, "Form1_DragDrop", form, drop(zipPath))
         Assert.Equal(New Size(20, 30), form.PictureBox1.Image.Size)
         Assert.True(form.Button1.Enabled)
+        Dim bad As String = Path.Combine(dir, "bad.png")
+        File.WriteAllText(bad, "not a picture")
+        Dim captions As New List(Of String)
+        Using AnswerMessages(captions)
+            Handler(form, "Form1_DragDrop", form, drop(Zip("bad.zip", bad)))
+        End Using
+        Assert.Equal({"Error"}, captions)
 
         Dim enter As DragEventArgs = drop(zipPath)
         Handler(form, "Form1_DragEnter", form, enter)
