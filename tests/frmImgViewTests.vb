@@ -285,27 +285,24 @@ Public Class frmImgViewTests
         Dim target As String = Path.Combine(dir, "saved.png")
         File.WriteAllText(target, "old")
 
-        ' Fills in the save dialog, then answers OK to the overwrite question and to the message.
+        ' Fills in the save dialog; AnswerMessages answers OK to the overwrite question and to the message.
         Dim captions As New List(Of String)
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick,
             Sub()
                 Dim dialog As Form = Application.OpenForms.Cast(Of Form).LastOrDefault
                 If dialog Is Nothing OrElse dialog Is form Then Return
-                If dialog.GetType.Name = "MessageBoxForm" Then
-                    captions.Add(dialog.Text)
-                    dialog.DialogResult = DialogResult.OK
-                Else
-                    Dim names As IEnumerable(Of Control) = Descendants(dialog).Where(Function(c) TypeOf c Is ComboBox AndAlso c.Text = "2")
-                    If names.Any Then
-                        names.First.Text = target
-                        ' Clicked after this tick returns, so that the timer ticks again in the question's loop.
-                        dialog.BeginInvoke(New MethodInvoker(AddressOf CType(dialog.AcceptButton, Button).PerformClick))
-                    End If
+                Dim names As IEnumerable(Of Control) = Descendants(dialog).Where(Function(c) TypeOf c Is ComboBox AndAlso c.Text = "2")
+                If names.Any Then
+                    names.First.Text = target
+                    ' Clicked after this tick returns, so that the timers tick again in the question's loop.
+                    dialog.BeginInvoke(New MethodInvoker(AddressOf CType(dialog.AcceptButton, Button).PerformClick))
                 End If
             End Sub
         timer.Start()
-        form.名前を付けて保存ToolStripMenuItem.PerformClick()
+        Using AnswerMessages(captions)
+            form.名前を付けて保存ToolStripMenuItem.PerformClick()
+        End Using
         timer.Dispose()
         Assert.Equal(File.ReadAllBytes(page), File.ReadAllBytes(target))
         Assert.Equal("保存しました", captions.Last)
