@@ -20,14 +20,14 @@ Public Class frmImgView
     End Sub
 
     Private Sub Form1_DragEnter(sender As Object, e As DragEventArgs) Handles Me.DragEnter
-        On Error GoTo L0
+        On Error GoTo Refuse_Drop
 
         ' Drops are refused while the form is disabled during loading or paging.
         If (e.Data.GetDataPresent(DataFormats.FileDrop) AndAlso Me.Enabled = True) Then
             e.Effect = DragDropEffects.Copy
             Return
         End If
-L0:
+Refuse_Drop:
         e.Effect = DragDropEffects.None
     End Sub
 
