@@ -3,11 +3,11 @@ Imports System.IO
 Public Class frmImgView
     Private form_Open_Flg As Boolean = False
 
-    Private Sub Form1_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub frmImgView_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         ' Focus goes to the picture so that its PreviewKeyDown gets the arrow keys.
         PictureBox1.Select()
     End Sub
-    Private Sub Form1_DragDrop(sender As Object, e As DragEventArgs) Handles Me.DragDrop
+    Private Sub frmImgView_DragDrop(sender As Object, e As DragEventArgs) Handles Me.DragDrop
         ' Only the first dropped file is used, and only a .zip is passed on.
         Dim zipFilePath As String = e.Data.GetData(DataFormats.FileDrop)(0)
         If Path.GetExtension(zipFilePath).ToLower = ".zip" Then
@@ -19,7 +19,7 @@ Public Class frmImgView
         End If
     End Sub
 
-    Private Sub Form1_DragEnter(sender As Object, e As DragEventArgs) Handles Me.DragEnter
+    Private Sub frmImgView_DragEnter(sender As Object, e As DragEventArgs) Handles Me.DragEnter
         On Error GoTo Refuse_Drop
 
         ' Drops are refused while the form is disabled during loading or paging.
@@ -31,7 +31,7 @@ Refuse_Drop:
         e.Effect = DragDropEffects.None
     End Sub
 
-    Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmImgView_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         INI_Save_Load(True)
 
         If copy_fileObject IsNot Nothing Then
@@ -44,13 +44,13 @@ Refuse_Drop:
         Timer1.Dispose()
         MenuStrip1.Dispose()
     End Sub
-    Private Sub Form1_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmImgView_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then
             Me.Close()
         End If
     End Sub
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmImgView_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Icon = My.Resources._2016_10_08_09_高岡02_119_convert
 
         Me.Text = "簡易画像ビューア"
@@ -169,7 +169,7 @@ Refuse_Drop:
         End If
     End Sub
 
-    Private Sub Form1_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles PictureBox1.PreviewKeyDown, Button1.PreviewKeyDown, Button2.PreviewKeyDown, Button3.PreviewKeyDown, btnLeftTurn.PreviewKeyDown
+    Private Sub PictureBox1_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles PictureBox1.PreviewKeyDown, Button1.PreviewKeyDown, Button2.PreviewKeyDown, Button3.PreviewKeyDown, btnLeftTurn.PreviewKeyDown
         If e.KeyCode = Keys.Left Then
             ' Left pages back and Right pages forward. Only the sender is used, so the event args
             ' are Nothing.
@@ -260,7 +260,7 @@ Refuse_Drop:
         Me.DestroyHandle()
     End Sub
 
-    Private Sub optPicture_SizeMode_Flg0_CheckedChanged(sender As Object, e As EventArgs) Handles chkPicture_SizeMode_Flg.CheckedChanged
+    Private Sub chkPicture_SizeMode_Flg_CheckedChanged(sender As Object, e As EventArgs) Handles chkPicture_SizeMode_Flg.CheckedChanged
         If form_Open_Flg = False Then
             If Me.IsHandleCreated Then
                 Picture_SizeMode_Flg = If(chkPicture_SizeMode_Flg.Checked, 1, 0)

@@ -176,25 +176,25 @@ Public Class frmImgViewTests
         Dim zipPath As String = Zip("a.zip", Picture("2.png", 20, 30, Color.Green))
         Dim drop = Function(file As String) New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.None)
 
-        Handler(form, "Form1_DragDrop", form, drop(Picture("3.png", 40, 20, Color.Yellow)))
+        Handler(form, "frmImgView_DragDrop", form, drop(Picture("3.png", 40, 20, Color.Yellow)))
         Assert.Equal(New Size(32, 24), form.PictureBox1.Image.Size)
-        Handler(form, "Form1_DragDrop", form, drop(zipPath))
+        Handler(form, "frmImgView_DragDrop", form, drop(zipPath))
         Assert.Equal(New Size(20, 30), form.PictureBox1.Image.Size)
         Assert.True(form.Button1.Enabled)
         Dim bad As String = Path.Combine(dir, "bad.png")
         File.WriteAllText(bad, "not a picture")
         Dim captions As New List(Of String)
         Using AnswerMessages(captions)
-            Handler(form, "Form1_DragDrop", form, drop(Zip("bad.zip", bad)))
+            Handler(form, "frmImgView_DragDrop", form, drop(Zip("bad.zip", bad)))
         End Using
         Assert.Equal({"Error"}, captions)
 
         Dim enter As DragEventArgs = drop(zipPath)
-        Handler(form, "Form1_DragEnter", form, enter)
+        Handler(form, "frmImgView_DragEnter", form, enter)
         Assert.Equal(DragDropEffects.Copy, enter.Effect)
         form.Enabled = False
         enter = drop(zipPath)
-        Handler(form, "Form1_DragEnter", form, enter)
+        Handler(form, "frmImgView_DragEnter", form, enter)
         Assert.Equal(DragDropEffects.None, enter.Effect)
     End Sub
 
@@ -207,12 +207,12 @@ Public Class frmImgViewTests
         Assert.False(File.Exists(first))
         Assert.True(File.Exists(temp_imgfile_path))
         Assert.Equal(New Size(20, 30), form.PictureBox1.Size)
-        Handler(form, "Form1_PreviewKeyDown", form.PictureBox1, New PreviewKeyDownEventArgs(Keys.Right))
+        Handler(form, "PictureBox1_PreviewKeyDown", form.PictureBox1, New PreviewKeyDownEventArgs(Keys.Right))
         form.Button1.PerformClick()
         Assert.Equal(0, temp_imgfile_Page_No)
         form.Button2.PerformClick()
         Assert.Equal(2, temp_imgfile_Page_No)
-        Handler(form, "Form1_PreviewKeyDown", form.PictureBox1, New PreviewKeyDownEventArgs(Keys.Left))
+        Handler(form, "PictureBox1_PreviewKeyDown", form.PictureBox1, New PreviewKeyDownEventArgs(Keys.Left))
         Assert.Equal("2.png", temp_imgFileName)
 
         ' The wheel pages only in fit mode.
@@ -331,7 +331,7 @@ Public Class frmImgViewTests
         Dim form As frmImgView = OpenForm(zipPath)
         Dim temp As String = temp_imgfile_path
         Assert.True(File.Exists(temp))
-        Handler(form, "Form1_KeyDown", form, New KeyEventArgs(Keys.Escape))
+        Handler(form, "frmImgView_KeyDown", form, New KeyEventArgs(Keys.Escape))
         Assert.True(form.IsDisposed)
         Assert.False(File.Exists(temp))
 
