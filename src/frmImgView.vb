@@ -327,7 +327,7 @@ Refuse_Drop:
                         ' This copies the extracted file byte for byte rather than re-encoding the
                         ' displayed bitmap, so rotations done in the viewer are not written.
                         System.IO.File.Copy(temp_imgfile_path, .FileName)
-                        MessageBox.Show($"画像を保存しました。", "保存しました", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        MessageBox.Show("画像を保存しました。", "保存しました", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Catch ex As Exception
                         MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
